@@ -1,0 +1,5 @@
+Namespace Updater
+Public Class ApplicationUpdaterNotificationBox
+
+End Class
+End Namespace
