@@ -40,7 +40,7 @@ Namespace Utils
 				' CreateInstance auf Typo[0]
 				ToArray = DirectCast(Array.CreateInstance(Me(0).GetType(), Count), Object())
 				For i As Integer = 0 To Count - 1
-					ToArray(i) = Me(i)
+					ToArray.SetValue(Me(i), i)
 				Next
 			Else
 				ToArray = New Object() {}

@@ -53,6 +53,16 @@ Namespace My
                 Return CType(Me("Obvono_ApplicationUpdater_AppUpdaterServer_UpdateService"),String)
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://localhost/appupdater/update.asmx"),  _
+         Global.System.Configuration.SpecialSettingAttribute(Global.System.Configuration.SpecialSetting.WebServiceUrl)>  _
+        Public ReadOnly Property AppUpdaterClient_AppUpdaterServer_UpdateService() As String
+            Get
+                Return CType(Me("AppUpdaterClient_AppUpdaterServer_UpdateService"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 

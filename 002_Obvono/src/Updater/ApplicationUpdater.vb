@@ -2,7 +2,7 @@ Imports System.ComponentModel
 Imports System.IO
 Imports System.Reflection
 Imports Obvono.Utils.ObvonoGlobal
-Imports Of_Updater_AppUpdaterServer = Obvono.Updater.AppUpdaterServer
+Imports Of_Updater_AppUpdaterServer = Obvono.Updater.UpdateProcess.AppUpdaterServer
 
 Namespace Updater
 Public Class ApplicationUpdater
@@ -58,7 +58,7 @@ Public Class ApplicationUpdater
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container
-        Me.AppUpdaterWS = New Obvono.Updater.AppUpdaterServer.UpdateService
+        Me.AppUpdaterWS = New Obvono.Updater.UpdateProcess.AppUpdaterServer.UpdateService
         Me.TmrStartup = New System.Windows.Forms.Timer(Me.components)
         '
         'AppUpdaterWS
@@ -73,14 +73,17 @@ Public Class ApplicationUpdater
         Me.TmrStartup.Interval = 3000
 
     End Sub
-    Friend WithEvents AppUpdaterWS As Obvono.Updater.AppUpdaterServer.UpdateService
+    Friend WithEvents AppUpdaterWS As Obvono.Updater.UpdateProcess.AppUpdaterServer.UpdateService
     Friend WithEvents TmrStartup As System.Windows.Forms.Timer
 
     <Category("Update Configuration")> _
-    Public ReadOnly Property ApplicationId() As String
+    Public Property ApplicationId() As String
         Get
             Return FApplicationId.ToString("D")
         End Get
+        Set(ByVal Value As String)
+            FApplicationId = New Guid(Value)
+        End Set
     End Property
 
     <Category("Update Configuration"), _

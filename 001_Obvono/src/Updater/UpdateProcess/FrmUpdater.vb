@@ -133,7 +133,7 @@ Public Class FrmUpdater
         Try
             For Index As Integer = 0 To FFiles.Length - 1
                 If FFileStreams(Index) <> "" Then   'We got the file
-                    Dim BaseFolder As String = ExtractFilePart(Me.GetType.Assembly.Location, FileSubPart.OnlyPath, "\"c)
+                    Dim BaseFolder As String = ExtractFilePart(Me.GetType.Assembly.Location, FileSubPart.OnlyPath, Path.DirectorySeparatorChar)
                     Dim FilePath As String = BaseFolder
                     If FFiles(Index).SubDirectory <> "" Then FilePath = IO.Path.Combine(FilePath, FFiles(Index).SubDirectory)
                     FilePath = IO.Path.Combine(FilePath, FFiles(Index).FileName)
@@ -170,7 +170,7 @@ Public Class FrmUpdater
     Private Sub LaunchApp()
         If Assigned(FAppVersionInfo) AndAlso FAppVersionInfo.ApplicationMainExeFile <> "" Then
             Try
-                Dim BaseFolder As String = ExtractFilePart(Me.GetType.Assembly.Location, FileSubPart.OnlyPath, "\"c)
+                Dim BaseFolder As String = ExtractFilePart(Me.GetType.Assembly.Location, FileSubPart.OnlyPath, Path.DirectorySeparatorChar)
                 Dim FilePath As String = Path.Combine(BaseFolder, FAppVersionInfo.ApplicationMainExeFile)
                 If IsInsideFolder(BaseFolder, FilePath) Then Process.Start(FilePath, "")
             Catch ex As Exception

@@ -52,8 +52,19 @@ Class INIFile
     End Sub
 
 
+    ''' <summary>
+    ''' Writes each section header, then its "key=value" lines, in the order ParseStream reads them.
+    ''' </summary>
     Public Sub SaveFile(ByVal theFilename As String)
-        'Not Implemented
+        Dim fHandle As Integer = FreeFile()
+        FileOpen(fHandle, theFilename, OpenMode.Output)
+        For Each Section As INISection In Me.Sections
+            PrintLine(fHandle, "[" & Section.Name & "]")
+            For Each Value As INIValue In Section.Values
+                PrintLine(fHandle, Value.Name & "=" & Value.Value)
+            Next
+        Next
+        FileClose(fHandle)
     End Sub
 
 

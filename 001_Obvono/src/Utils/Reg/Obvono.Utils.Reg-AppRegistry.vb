@@ -26,9 +26,8 @@ Class AppRegistry
     Public Function GetAppRootKey(Optional ByVal useCurrentUser As Boolean = True, Optional ByVal allowWriteAccess As Boolean = True) As RegistryKey
         Dim RootKey As RegistryKey
         If useCurrentUser Then
-            ' An empty machine name opens the local registry.
-            RootKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.CurrentUser, "")
-        Else : RootKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, "")
+            RootKey = RegistryKey.OpenBaseKey(RegistryHive.CurrentUser, RegistryView.Default)
+        Else : RootKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Default)
         End If
         Dim AppKey As RegistryKey = RootKey.OpenSubKey("SOFTWARE\" & FCompany & "\" & FApplication, allowWriteAccess)
         ' With read-only access a missing key is not created, and Nothing is returned.
@@ -57,8 +56,8 @@ Class AppRegistry
     Public Function ReadString(ByVal subPath As String, ByVal valueName As String, ByVal defaultValue As String, Optional ByVal useCurrentUser As Boolean = True) As String
         Dim RootKey As RegistryKey
         If useCurrentUser Then
-            RootKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.CurrentUser, "")
-        Else : RootKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, "")
+            RootKey = RegistryKey.OpenBaseKey(RegistryHive.CurrentUser, RegistryView.Default)
+        Else : RootKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Default)
         End If
 
         ' subPath is appended right after the application name, so it must begin with a backslash
@@ -81,8 +80,8 @@ Class AppRegistry
     Public Sub WriteString(ByVal subPath As String, ByVal valueName As String, ByVal value As String, Optional ByVal useCurrentUser As Boolean = True)
         Dim RootKey As RegistryKey
         If useCurrentUser Then
-            RootKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.CurrentUser, "")
-        Else : RootKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, "")
+            RootKey = RegistryKey.OpenBaseKey(RegistryHive.CurrentUser, RegistryView.Default)
+        Else : RootKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Default)
         End If
 
         If Not subPath = "" Then subPath = ObvonoGlobal.StrTrimmRight(ObvonoGlobal.StrAddLeft(subPath, "\"), "\", False)
@@ -97,8 +96,8 @@ Class AppRegistry
     Public Sub DeleteKey(ByVal subPath As String, ByVal keyName As String, Optional ByVal useCurrentUser As Boolean = True)
         Dim RootKey As RegistryKey
         If useCurrentUser Then
-            RootKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.CurrentUser, "")
-        Else : RootKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, "")
+            RootKey = RegistryKey.OpenBaseKey(RegistryHive.CurrentUser, RegistryView.Default)
+        Else : RootKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Default)
         End If
         If Not subPath = "" Then subPath = ObvonoGlobal.StrTrimmRight(ObvonoGlobal.StrAddLeft(subPath, "\"), "\", False)
         Dim AppKey As RegistryKey = RootKey.OpenSubKey("SOFTWARE\" & FCompany & "\" & FApplication & subPath, True)

@@ -10,8 +10,7 @@ Namespace Utils.Reg
         Public Shared Function SetValue(ByVal RegRoot As RegistryHive, ByVal Path As String, ByVal Name As String, ByVal Value As Object, Optional ByVal CreateKeyIfNotExist As Boolean = True) As Boolean
             Dim rootKey, subKey As RegistryKey
             Try
-                ' An empty machine name opens the local computer's hive.
-                rootKey = RegistryKey.OpenRemoteBaseKey(RegRoot, "")
+                rootKey = RegistryKey.OpenBaseKey(RegRoot, RegistryView.Default)
                 subKey = rootKey.OpenSubKey(Path, True)
                 If subKey Is Nothing Then
                     ' With creation disabled, a missing key fails without writing.
@@ -33,7 +32,7 @@ Namespace Utils.Reg
             ' The default stands when key or value is missing; unlike SetValue, exceptions
             ' propagate.
             Dim result As Object = defaultValue
-            Dim rootKey As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegRoot, "")
+            Dim rootKey As RegistryKey = RegistryKey.OpenBaseKey(RegRoot, RegistryView.Default)
             Dim subKey As RegistryKey = rootKey.OpenSubKey(Path, False)
             If subKey IsNot Nothing Then
                 result = subKey.GetValue(Name, result)
@@ -44,7 +43,7 @@ Namespace Utils.Reg
         End Function
 
         Public Shared Function GetKey(ByVal RegRoot As RegistryHive, ByVal Path As String) As RegistryKey
-            Dim rootKey As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegRoot, "")
+            Dim rootKey As RegistryKey = RegistryKey.OpenBaseKey(RegRoot, RegistryView.Default)
             Dim subKey As RegistryKey = rootKey.OpenSubKey(Path, False)
             rootKey.Close()
             ' Nothing when the path is missing; otherwise the caller owns and must close the key.

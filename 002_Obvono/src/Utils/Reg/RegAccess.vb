@@ -3,8 +3,7 @@ Namespace Utils.Reg
 Friend Class RegAccess
     Public Shared Function SetValue(ByVal RegRoot As RegistryHive, ByVal Path As String, ByVal Name As String, ByVal Value As Object, Optional CreateKeyIfNotExist As Boolean = True) As Boolean
         Try
-            ' An empty machine name opens the local computer's hive.
-            Dim KeyRoot As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegRoot, "")
+            Dim KeyRoot As RegistryKey = RegistryKey.OpenBaseKey(RegRoot, RegistryView.Default)
             Dim Key As RegistryKey = KeyRoot.OpenSubKey(Path, True)
             If Key Is Nothing Then
                 ' With creation off, a missing key returns False and writes nothing.
@@ -25,7 +24,7 @@ Friend Class RegAccess
     Public Shared Function GetValue(ByVal RegRoot As RegistryHive, ByVal Path As String, ByVal Name As String, Optional ByVal defaultValue As Object = Nothing) As Object
 
         Dim Result As Object = defaultValue
-        Dim KeyRoot As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegRoot, "")
+        Dim KeyRoot As RegistryKey = RegistryKey.OpenBaseKey(RegRoot, RegistryView.Default)
         Dim Key As RegistryKey = KeyRoot.OpenSubKey(Path, False)
         If Key IsNot Nothing Then
             ' defaultValue applies only to a missing key; a missing value yields Nothing.
@@ -42,7 +41,7 @@ Friend Class RegAccess
     ''' </summary>
     Public Shared Function GetKey(ByVal RegRoot As RegistryHive, ByVal Path As String) As RegistryKey
 
-        Dim KeyRoot As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegRoot, "")
+        Dim KeyRoot As RegistryKey = RegistryKey.OpenBaseKey(RegRoot, RegistryView.Default)
         Dim Key As RegistryKey = KeyRoot.OpenSubKey(Path, False)
         KeyRoot.Close()
         Return Key

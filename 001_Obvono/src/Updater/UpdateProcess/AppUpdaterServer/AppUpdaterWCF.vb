@@ -8,7 +8,8 @@ Namespace Updater.UpdateProcess.AppUpdaterServer
 
             ' Trimming leaves exactly one slash before the file name, whether or not the address
             ' ends with one.
-            MyBase.New(domain.Url.Trim("/"c) & "/AppUpdaterWCF.asmx")
+            MyBase.New()
+            Me.Url = domain.Url.Trim("/"c) & "/AppUpdaterWCF.asmx"
 
         End Sub
 
@@ -18,6 +19,15 @@ Namespace Updater.UpdateProcess.AppUpdaterServer
 
         End Function
 
+    End Class
+
+    ''' <summary>The address of the update host, as the registry holds it.</summary>
+    Friend Class DomainType
+        Public ReadOnly Url As String
+
+        Public Sub New(ByVal url As String)
+            Me.Url = url
+        End Sub
     End Class
 
 End Namespace

@@ -4,6 +4,7 @@ Imports System.Xml.Serialization
 
 Namespace Updater.UpdateProcess.AppUpdaterServer
     
+    <System.Web.Services.WebServiceBindingAttribute(Name:="AppUpdaterWCFSoap", [Namespace]:="http://updater.example/")>  _
     Partial Public Class AppUpdaterWCF
         Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
         

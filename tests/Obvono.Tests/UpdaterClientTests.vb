@@ -1,0 +1,100 @@
+Imports System.IO
+Imports System.Net.Sockets
+Imports Microsoft.Win32
+Imports Obvono.Updater
+Imports Obvono.Updater.UpdateProcess
+Imports Obvono.Updater.UpdateProcess.AppUpdaterServer
+
+Public Class UpdaterClientTests
+    Implements IClassFixture(Of UpdateServerFixture)
+
+    Private ReadOnly Server As UpdateServerFixture
+
+    Public Sub New(ByVal server As UpdateServerFixture)
+        Me.Server = server
+    End Sub
+
+    ''' <summary>A folder holding AppUpdaterClient.exe, as Obvono.dll carries it, and its libraries.</summary>
+    Public Shared Function NewClientFolder() As String
+        Dim folder As String = NewTempFolder()
+        For Each library As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "System.*.dll")
+            File.Copy(library, Path.Combine(folder, Path.GetFileName(library)))
+        Next
+        Using resource As Stream = GetType(ApplicationUpdater).Assembly.GetManifestResourceStream("Obvono.Updater.AppUpdaterClient.exe"),
+              target As FileStream = File.Create(Path.Combine(folder, "AppUpdaterClient.exe"))
+            resource.CopyTo(target)
+        End Using
+        Return folder
+    End Function
+
+    <Fact>
+    Public Sub U1_WithoutTwoArgumentsTheArgumentsAreShown()
+        Using answerer As New MessageBoxAnswerer("OK")
+            MainModule.Main(New String() {})
+            Assert.Contains("Arguments: [ServerURL] [ApplicationID]", Assert.Single(answerer.Texts))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub U2_TheClientBringsTheReleaseIntoItsFolderAndEnds()
+        Dim applicationId As String = Server.AddApplication("2.0.0.0", "app.txt", "sub/data.txt")
+        Dim folder As String = NewClientFolder()
+        Directory.CreateDirectory(Path.Combine(folder, "sub"))
+
+        Using client As Process = Process.Start(New ProcessStartInfo(Path.Combine(folder, "AppUpdaterClient.exe"), Server.Url & " " & applicationId) With {.UseShellExecute = False})
+            Assert.True(client.WaitForExit(60000), "the client did not end by itself")
+        End Using
+        Assert.Equal("content of app.txt", File.ReadAllText(Path.Combine(folder, "app.txt")))
+        Assert.Equal("content of sub/data.txt", File.ReadAllText(Path.Combine(folder, "sub", "data.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub U3_AnUnknownApplicationEndsInTheErrorState()
+        Dim updater As New FrmUpdater() With {.ServerUrl = Server.Url, .ApplicationID = Guid.NewGuid().ToString("D")}
+        Dim filesBefore As Integer = Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory).Length
+
+        Assert.True(RunForm(updater, Function() updater.BtnCancel.Text = "Close"))
+        Assert.Contains("Error: Unknown application", updater.TxtStatus.Text)
+        Assert.Equal(filesBefore, Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory).Length)
+    End Sub
+
+    <Fact>
+    Public Sub U3_AnUnreachableServerEndsInTheErrorState()
+        Dim updater As New FrmUpdater() With {.ServerUrl = "http://localhost:" & FreePort(), .ApplicationID = Guid.NewGuid().ToString("D")}
+
+        Assert.True(RunForm(updater, Function() updater.BtnCancel.Text = "Close"))
+        Assert.Contains("Error: ", updater.TxtStatus.Text)
+    End Sub
+
+    <Fact>
+    Public Sub U4_ClosingDuringTheUpdateAsksAndNoKeepsTheWindow()
+        ' A server that takes the call and never answers keeps the update running.
+        Dim silent As New TcpListener(Net.IPAddress.Loopback, 0)
+        silent.Start()
+        Dim updater As New FrmUpdater() With {.ServerUrl = "http://localhost:" & CType(silent.LocalEndpoint, Net.IPEndPoint).Port, .ApplicationID = Guid.NewGuid().ToString("D")}
+        Dim stillOpen As Boolean = False
+
+        Using answerer As New MessageBoxAnswerer("No")
+            RunForm(updater, Function()
+                                 updater.Close()
+                                 stillOpen = Not updater.IsDisposed AndAlso updater.Visible
+                                 answerer.Answer = "Yes"
+                                 Return True
+                             End Function)
+            Assert.True(stillOpen, "No closed the window")
+            Assert.Contains("Realy abort current Update Procedure?", answerer.Texts(0))
+        End Using
+        silent.Stop()
+    End Sub
+
+    <Fact>
+    Public Sub U5_InitTakesTheAddressFromTheRegistry()
+        Registry.LocalMachine.DeleteSubKeyTree("Obvono", False)
+        Assert.Equal("http://www.apphost.example/w/whef/ws/AppUpdater/AppUpdaterWCF.asmx", AppUpdaterWCF.Init().Url)
+
+        Registry.LocalMachine.CreateSubKey("Obvono").SetValue("AppUpdaterClient", "http://localhost:8086/updates/")
+        Assert.Equal("http://localhost:8086/updates/AppUpdaterWCF.asmx", AppUpdaterWCF.Init().Url)
+        Registry.LocalMachine.DeleteSubKeyTree("Obvono", False)
+    End Sub
+
+End Class
