@@ -45,6 +45,9 @@ Public Module Support
     Public Function RunForm(ByVal form As Form, ByVal check As Func(Of Boolean), Optional ByVal timeoutSeconds As Integer = 60) As Boolean
         Dim met As Boolean = False
         Dim giveUp As Date = Now.AddSeconds(timeoutSeconds)
+        ' Calls that end asynchronously come back on this loop, as in a program.
+        Dim previous As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         Using timer As New Timer() With {.Interval = 100}
             AddHandler timer.Tick, Sub()
                                        If met Then Return
@@ -57,6 +60,7 @@ Public Module Support
             timer.Start()
             Application.Run(form)
         End Using
+        Threading.SynchronizationContext.SetSynchronizationContext(previous)
         Return met
     End Function
 
@@ -122,6 +126,10 @@ Public Class UpdateServerFixture
             File.WriteAllText(filePath, "content of " & fileName)
         Next
         Return applicationId
+    End Function
+
+    Public Function VersionIdOf(ByVal applicationId As String) As String
+        Return File.ReadAllLines(Path.Combine(DataFolder, applicationId, "version.txt")).First(Function(line) line.StartsWith("CurrentVersionGuid=")).Substring(19)
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
