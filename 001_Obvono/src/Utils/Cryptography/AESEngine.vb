@@ -147,7 +147,7 @@ Namespace Utils.Cryptography
             rv = vstrStringWithNulls
 
             Do While intPosition > 0
-                intPosition = InStr(intPosition, vstrStringWithNulls, vbNullChar)
+                intPosition = InStr(intPosition, rv, vbNullChar)
 
                 If intPosition > 0 Then
                     rv = Left$(rv, intPosition - 1) & Right$(rv, Len(rv) - intPosition)

@@ -7,7 +7,7 @@ Namespace Utils.Cryptography
 
         Public Shared Function MakeHash(ByVal theString As String) As String
             Dim md5 As New MD5CryptoServiceProvider()
-            Dim res As String = ObvonoGlobal.StringDecode(md5.ComputeHash(ObvonoGlobal.StringEncode(theString, ObvonoGlobal.StringCodesets.CodeANSI)), ObvonoGlobal.StringCodesets.CodeANSI)
+            Dim res As String = ObvonoGlobal.StringDecode(md5.ComputeHash(ObvonoGlobal.StringEncode(theString, ObvonoGlobal.StringCodesets.CodeANSI).ToArray()), ObvonoGlobal.StringCodesets.CodeANSI)
             Return res
         End Function
 

@@ -22,6 +22,7 @@ Namespace Utils.Networking
 		Private FClientSocket As Socket = Nothing
 		Private FTimeoutSeconds As Integer = 30
 		Private FIsConnected As Boolean = False
+		Private FPending As String = ""
 
 		' simple Factory Method
 		Public Shared Function Create(ByVal theServer As String, Optional ByVal theUser As String = "", Optional ByVal thePassword As String = "", Optional ByVal InitalDir As String = "", Optional ByVal TimeoutSecs As Integer = 30, Optional ByVal PortNr As Integer = 21, Optional ByVal theLocalPath As String = "") As FtpClient
@@ -643,6 +644,7 @@ Namespace Utils.Networking
 				If FClientSocket.Connected Then FClientSocket.Close()
 				FClientSocket = Nothing
 			End If
+			FPending = ""
 			FIsConnected = False
 		End Sub
 
@@ -684,22 +686,17 @@ Namespace Utils.Networking
 		''' <returns>a string containing a single line of response</returns>
 		Private Function ReadLine() As String
 			Dim RetV As String = ""
+			' replies that arrive together wait in FPending, each call takes the next line
+			Dim LineEnd As Integer = FPending.IndexOf(vbLf)
 
-			If Fmessage <> "" Then
-				Fmessage = StrAddRight(Fmessage, vbCr)
-			End If
-
-			Do
+			Do While LineEnd = -1
 				FBytes = FClientSocket.Receive(FBuffer, FBuffer.Length, SocketFlags.None)
-				Fmessage &= FEncoding.GetString(FBuffer, 0, FBytes)
-			Loop Until FBytes < FBuffer.Length
-
-			Dim Retval As String() = Fmessage.Replace(vbLf.ToString, "").Split(CChar(vbCr))
-			If Fmessage.Length > 2 Then
-				Fmessage = Retval(Retval.Length - 2)
-			Else
-				Fmessage = Retval(0)
-			End If
+				If FBytes = 0 Then FPending &= vbLf ' connection closed
+				FPending &= FEncoding.GetString(FBuffer, 0, FBytes)
+				LineEnd = FPending.IndexOf(vbLf)
+			Loop
+			Fmessage = FPending.Substring(0, LineEnd).Replace(vbCr, "")
+			FPending = FPending.Substring(LineEnd + 1)
 
 			If Fmessage.Length > 4 And Not Fmessage.Substring(3, 1).Equals(" ") Then
 				RetV = ReadLine()
