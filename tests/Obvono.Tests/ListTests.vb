@@ -25,6 +25,10 @@ Public Class ListTests
 
         list.RemoveItem("x")
         Assert.Equal(2, list.IndexOf("c"))
+        list.MoveDown(0, 2)
+        list.MoveUp(1)
+        Assert.Equal("b,c,a", Names(list))
+        Assert.Equal(2, list.IndexOf("a"))
         Assert.Equal("b-value", CType(list("B"), NamedString).String)
         Assert.Null(list("x"))
 

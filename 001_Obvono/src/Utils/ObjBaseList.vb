@@ -352,6 +352,7 @@ Namespace Utils
                 Dim lastObj As Object = MyBase.Item(index)
                 MyBase.Item(index) = MyBase.Item(index + steps)
                 MyBase.Item(index + steps) = lastObj
+                If Assigned(FNameHashes) Then RebuildHash()
                 RaiseHasChanged()
             End If
         End Sub
@@ -363,6 +364,7 @@ Namespace Utils
                 Dim lastObj As Object = MyBase.Item(index)
                 MyBase.Item(index) = MyBase.Item(index - steps)
                 MyBase.Item(index - steps) = lastObj
+                If Assigned(FNameHashes) Then RebuildHash()
                 RaiseHasChanged()
             End If
         End Sub
