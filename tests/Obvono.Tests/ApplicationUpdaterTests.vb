@@ -23,8 +23,7 @@ Public Class ApplicationUpdaterTests
     ''' libraries AppUpdaterClient needs.
     ''' </summary>
     Private Shared Function NewHostProgram(ByRef folder As String) As String
-        Dim hostFolder As String = UpdaterClientTests.NewClientFolder()
-        File.Delete(Path.Combine(hostFolder, "AppUpdaterClient.exe"))
+        Dim hostFolder As String = NewProgramFolder()
         Dim name As New AssemblyName("Host" & Guid.NewGuid().ToString("N")) With {.Version = New Version(1, 0, 0, 0)}
         Dim builder As AssemblyBuilder = AppDomain.CurrentDomain.DefineDynamicAssembly(name, AssemblyBuilderAccess.Save, hostFolder)
         builder.DefineDynamicModule(name.Name, name.Name & ".dll")

@@ -1,7 +1,5 @@
-Imports System.IO
 Imports System.Reflection
 Imports Microsoft.Win32
-Imports Obvono.Updater
 Imports Obvono.Utils.Reg
 
 Public Class RegistryTests
@@ -9,14 +7,10 @@ Public Class RegistryTests
     Private ReadOnly KeyPath As String = "SOFTWARE\ObvonoTests\" & Guid.NewGuid().ToString("N")
 
     ''' <summary>001's RegAccess, which only AppUpdaterClient.exe compiles, called by reflection.</summary>
+    Private Shared ReadOnly ClientRegAccessType As Type = Assembly.Load(ClientProgram()).GetType("Obvono.Utils.Reg.RegAccess", True)
+
     Private Shared Function ClientRegAccess(ByVal method As String, ByVal ParamArray arguments As Object()) As Object
-        Dim client As Assembly
-        Using resource As Stream = GetType(ApplicationUpdater).Assembly.GetManifestResourceStream("Obvono.Updater.AppUpdaterClient.exe"),
-              bytes As New MemoryStream()
-            resource.CopyTo(bytes)
-            client = Assembly.Load(bytes.ToArray())
-        End Using
-        Return client.GetType("Obvono.Utils.Reg.RegAccess", True).GetMethod(method).Invoke(Nothing, arguments)
+        Return ClientRegAccessType.GetMethod(method).Invoke(Nothing, arguments)
     End Function
 
     <Fact>

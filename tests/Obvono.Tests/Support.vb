@@ -14,6 +14,24 @@ Public Module Support
         Return folder
     End Function
 
+    ''' <summary>A temp folder holding the libraries that a program of Obvono needs beside it.</summary>
+    Public Function NewProgramFolder() As String
+        Dim folder As String = NewTempFolder()
+        For Each library As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "System.*.dll")
+            File.Copy(library, Path.Combine(folder, Path.GetFileName(library)))
+        Next
+        Return folder
+    End Function
+
+    ''' <summary>AppUpdaterClient.exe, as Obvono.dll carries it.</summary>
+    Public Function ClientProgram() As Byte()
+        Using resource As Stream = GetType(Updater.ApplicationUpdater).Assembly.GetManifestResourceStream("Obvono.Updater.AppUpdaterClient.exe"),
+              bytes As New MemoryStream()
+            resource.CopyTo(bytes)
+            Return bytes.ToArray()
+        End Using
+    End Function
+
     Public Function FreePort() As Integer
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()

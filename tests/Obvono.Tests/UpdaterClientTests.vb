@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Net.Sockets
 Imports Microsoft.Win32
-Imports Obvono.Updater
 Imports Obvono.Updater.UpdateProcess
 Imports Obvono.Updater.UpdateProcess.AppUpdaterServer
 
@@ -14,16 +13,10 @@ Public Class UpdaterClientTests
         Me.Server = server
     End Sub
 
-    ''' <summary>A folder holding AppUpdaterClient.exe, as Obvono.dll carries it, and its libraries.</summary>
-    Public Shared Function NewClientFolder() As String
-        Dim folder As String = NewTempFolder()
-        For Each library As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "System.*.dll")
-            File.Copy(library, Path.Combine(folder, Path.GetFileName(library)))
-        Next
-        Using resource As Stream = GetType(ApplicationUpdater).Assembly.GetManifestResourceStream("Obvono.Updater.AppUpdaterClient.exe"),
-              target As FileStream = File.Create(Path.Combine(folder, "AppUpdaterClient.exe"))
-            resource.CopyTo(target)
-        End Using
+    ''' <summary>A folder holding AppUpdaterClient.exe and its libraries.</summary>
+    Private Shared Function NewClientFolder() As String
+        Dim folder As String = NewProgramFolder()
+        File.WriteAllBytes(Path.Combine(folder, "AppUpdaterClient.exe"), ClientProgram())
         Return folder
     End Function
 
