@@ -30,15 +30,18 @@ Public Class UpdaterClientTests
 
     <Fact>
     Public Sub U2_TheClientBringsTheReleaseIntoItsFolderAndEnds()
-        Dim applicationId As String = Server.AddApplication("2.0.0.0", "app.txt", "sub/data.txt")
+        Dim applicationId As String = Server.AddApplication("2.0.0.0", "app.txt", "sub/data.txt", "every.bin")
+        Dim released As String = Path.Combine(Server.DataFolder, applicationId, "files")
+        File.WriteAllBytes(Path.Combine(released, "every.bin"), Enumerable.Range(0, 256).Select(Function(b) CByte(b)).ToArray())
         Dim folder As String = NewClientFolder()
         Directory.CreateDirectory(Path.Combine(folder, "sub"))
 
         Using client As Process = Process.Start(New ProcessStartInfo(Path.Combine(folder, "AppUpdaterClient.exe"), Server.Url & " " & applicationId) With {.UseShellExecute = False})
             Assert.True(client.WaitForExit(60000), "the client did not end by itself")
         End Using
-        Assert.Equal("content of app.txt", File.ReadAllText(Path.Combine(folder, "app.txt")))
-        Assert.Equal("content of sub/data.txt", File.ReadAllText(Path.Combine(folder, "sub", "data.txt")))
+        For Each fileName As String In New String() {"app.txt", Path.Combine("sub", "data.txt"), "every.bin"}
+            Assert.Equal(File.ReadAllBytes(Path.Combine(released, fileName)), File.ReadAllBytes(Path.Combine(folder, fileName)))
+        Next
     End Sub
 
     <Fact>

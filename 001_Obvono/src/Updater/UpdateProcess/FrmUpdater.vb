@@ -110,7 +110,7 @@ Public Class FrmUpdater
         Dim stream As Stream = Nothing
         Try
             stream = response.GetResponseStream()
-            Dim reader As StreamReader = New StreamReader(stream, Encoding.Default)
+            Dim reader As StreamReader = New StreamReader(stream, Encoding.GetEncoding(28591))
             FFileStreams(index) = reader.ReadToEnd()
             reader.Close()
             reader = Nothing
@@ -145,7 +145,7 @@ Public Class FrmUpdater
                         Do
                             Try
                                 Counter += 1
-                                File.WriteAllText(FilePath, FFileStreams(Index), System.Text.Encoding.Default)
+                                File.WriteAllText(FilePath, FFileStreams(Index), System.Text.Encoding.GetEncoding(28591))
                                 Counter = 99
                             Catch ex As IO.IOException
                                 Thread.Sleep(1000)
