@@ -42,9 +42,10 @@ Public Class FtpClientTests
 
         client.UploadFile("local.txt")
         client.UploadStream(New MemoryStream(Text.Encoding.ASCII.GetBytes("stream content")), "stream.txt")
-        Assert.Equal({"local.txt", "stream.txt"}, client.GetFileList("").Cast(Of String).Where(Function(name) name <> "").OrderBy(Function(name) name))
+        Assert.Equal({"local.txt", "stream.txt"}, client.GetFileList("").Cast(Of String).OrderBy(Function(name) name))
         Assert.Equal(13L, client.GetFileSize("local.txt"))
 
+        File.WriteAllText(Path.Combine(LocalFolder, "copy.txt"), StrDup(200, "o"))
         client.DownloadFile("local.txt", "copy.txt")
         Assert.Equal("local content", File.ReadAllText(Path.Combine(LocalFolder, "copy.txt")))
         Assert.Equal("stream content", Text.Encoding.ASCII.GetString(client.DownloadStream("stream.txt").ToArray()))

@@ -25,6 +25,17 @@ Public Class GlobalTests
     End Sub
 
     <Fact>
+    Public Sub G1_ACharacterSplitBetweenTwoChunksComesBackWhole()
+        ' Two-byte characters and surrogate pairs straddle the 512-character, 512-byte and 2048-byte chunks.
+        Dim text As String = "x" & StrDup(1100, "ä") & String.Concat(Enumerable.Repeat(Char.ConvertFromUtf32(&H1F600), 300))
+        For Each codeset As StringCodesets In {StringCodesets.CodeUTF8, StringCodesets.CodeUnicode}
+            Dim stream As MemoryStream = StringEncode(text, codeset)
+            Assert.Equal(text, StringDecode(stream, codeset))
+            Assert.Equal(text, StringDecode(stream.ToArray(), codeset))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub G1_CopyStreamCopiesTheWholeSourceToTheStartOfTheTarget()
         Dim source As MemoryStream = StringEncode(StrDup(1100, "s"), StringCodesets.CodeASCII)
         Dim target As MemoryStream = StringEncode(StrDup(1200, "t"), StringCodesets.CodeASCII)
@@ -65,8 +76,8 @@ Public Class GlobalTests
     <Fact>
     Public Sub G1_GetFreeTempFileCountsUpPastFilesItMayNotDelete()
         Dim baseName As String = "obvono" & Guid.NewGuid().ToString("N")
-        Dim first As String = GetFreeTempFile("D:\pkg\" & baseName & ".exe")
-        Assert.EndsWith(baseName & "_001.exe", first)
+        Dim first As String = GetFreeTempFile(Path.Combine(Path.GetTempPath(), "pkg", baseName & ".exe"))
+        Assert.Equal(Path.Combine(Path.GetTempPath(), baseName & "_001.exe"), first)
         File.WriteAllText(first, "taken")
         Assert.EndsWith(baseName & "_002.exe", GetFreeTempFile(baseName & ".exe", False))
         Assert.Equal(first, GetFreeTempFile(baseName & ".exe"))

@@ -54,6 +54,10 @@ Public Class HtmlParserTests
         list.RemoveElements("b")
         Assert.Equal("Hello bold <em>it</em><br> tail<em>second</em>", list.GetStream())
 
+        Dim nested As HtmlSuperElementList = HtmlSuperElementList.Create("<p>Hello <b>bold <i>deep</i></b> world</p>")
+        nested.RemoveElements("i", True, False)
+        Assert.Equal("<p>Hello <b>bold </b> world</p>", nested.GetStream())
+
         Dim empty As HtmlSuperElementList = HtmlSuperElementList.Create("<div><p></p></div><b>x</b><p> </p>")
         empty.RemoveEmptyElements()
         Assert.Equal("<b>x</b>", empty.GetStream())

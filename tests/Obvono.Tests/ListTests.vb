@@ -32,6 +32,22 @@ Public Class ListTests
         Assert.Equal("b-value", CType(list("B"), NamedString).String)
         Assert.Null(list("x"))
 
+        list.Add(Named("d"))
+        list.Add(Named("e"))
+        list.Add(Named("f"))
+        list.Remove(list("c"))
+        Assert.Equal(1, list.IndexOf("a"))
+        Assert.False(list.Contains("c"))
+        list.RemoveAt(0)
+        Assert.Equal(0, list.IndexOf("a"))
+        list.RemoveRange(0, 1)
+        Assert.Equal(0, list.IndexOf("d"))
+        Dim removed As New ObjBaseList()
+        removed.Add(list("d"))
+        list.RemoveList(removed)
+        Assert.Equal("e,f", Names(list))
+        Assert.Equal(1, list.IndexOf("f"))
+
         list.Clear()
         Assert.Equal(0, list.Add(Named("a")))
     End Sub

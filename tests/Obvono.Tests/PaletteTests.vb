@@ -36,6 +36,14 @@ Public Class PaletteTests
         Assert.Equal(0, palette.GetColorIndex(Color.FromArgb(1, 42, 7)))
         Assert.Equal(1, palette.GetColorIndex(Color.FromArgb(0, 0, 7)))
         Assert.Equal(-1, palette.GetColorIndex(Color.FromArgb(1, 23, 7)))
+
+        ' 257 colours used eleven times each: the tier of ten or more uses fills the palette.
+        Dim crowded As New Bitmap(257, 11)
+        For index As Integer = 0 To 257 * 11 - 1
+            Dim colour As Integer = index Mod 257
+            crowded.SetPixel(colour, index \ 257, Color.FromArgb(colour \ 256, colour Mod 256, 9))
+        Next
+        Assert.Equal(256, ColorPaletteGenerator.Get8bppPalette(crowded).Count)
     End Sub
 
 End Class

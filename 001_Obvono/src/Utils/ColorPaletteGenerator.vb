@@ -94,12 +94,12 @@ Namespace Utils
             End If
 
             If lowest2 > -1 Then
-                'Todos >= a Lowest2 deben ser incluidos
+                'Los del nivel Lowest2 (el nivel 10 cuenta 10 o más usos) hasta 256
                 For X = 0 To Count - 1
                     If result.Count >= 256 Then
                         Exit For
                     End If
-                    If CType(Me(X), ColorPaletteItem).UseCount = lowest2 Then
+                    If Math.Min(CType(Me(X), ColorPaletteItem).UseCount, 10) = lowest2 Then
                         result.AddItem(CType(Me(X), ColorPaletteItem))
                     End If
                 Next

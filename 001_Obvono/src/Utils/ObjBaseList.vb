@@ -323,11 +323,13 @@ Namespace Utils
 
         Overrides Sub RemoveAt(ByVal index As Integer)
             MyBase.RemoveAt(index)
+            If Assigned(FNameHashes) Then RebuildHash()
             RaiseHasChanged()
         End Sub
 
         Overrides Sub RemoveRange(ByVal index As Integer, ByVal count As Integer)
             MyBase.RemoveRange(index, count)
+            If Assigned(FNameHashes) Then RebuildHash()
             RaiseHasChanged()
         End Sub
 

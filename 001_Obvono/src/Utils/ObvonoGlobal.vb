@@ -73,8 +73,9 @@ Namespace Utils
 
 		''' <summary>
 		''' Encodes in chunks of 512 characters and writes each chunk at the target's current
-		''' position. GetBytes never emits a byte order mark, so UTF-8 and Unicode output carries no
-		''' preamble. A null string throws on the Length access.
+		''' position; a surrogate pair split between two chunks is carried by the encoder. GetBytes
+		''' never emits a byte order mark, so UTF-8 and Unicode output carries no preamble. A null
+		''' string throws on the Length access.
 		''' </summary>
 		Public Sub StringEncodeTo(ByVal theString As String, ByVal targetStream As System.IO.Stream, Optional ByVal UseCodeset As StringCodesets = StringCodesets.CodeANSI)
 			' Variablen
@@ -83,6 +84,7 @@ Namespace Utils
 			Dim stringLength As Integer
 			Dim bytesEncoded As Integer
 			Dim encoding As System.Text.Encoding
+			Dim encoder As System.Text.Encoder
 			' Init
 			stringPosition = 0
 			' Codeset festlegen
@@ -99,6 +101,7 @@ Namespace Utils
 				Case StringCodesets.CodeANSI
 					encoding = System.Text.Encoding.Default
 			End Select
+			encoder = encoding.GetEncoder()
 			' Puffer für die maximale Bytezahl von 512 Zeichen
 			ReDim subStrings(encoding.GetMaxByteCount(512))
 			Do
@@ -109,7 +112,7 @@ Namespace Utils
 					stringLength = theString.Length - stringPosition
 				End If
 				' Substring binär bereitstellen
-				bytesEncoded = encoding.GetBytes(theString.ToCharArray(), stringPosition, stringLength, subStrings, 0)
+				bytesEncoded = encoder.GetBytes(theString.ToCharArray(), stringPosition, stringLength, subStrings, 0, stringLength < 512)
 				' Substring schreiben
 				targetStream.Write(subStrings, 0, bytesEncoded)
 				stringPosition += stringLength
@@ -119,7 +122,8 @@ Namespace Utils
 
 		''' <summary>
 		''' Rewinds first, so the whole stream is decoded whatever its position, and the stream must
-		''' support Seek and Length. A 1300-byte stream is read as 512, 512 and 276 bytes.
+		''' support Seek and Length. A 1300-byte stream is read as 512, 512 and 276 bytes; a character
+		''' split between two chunks is carried by the decoder.
 		''' </summary>
 		Public Function StringDecode(ByVal theStream As System.IO.Stream, Optional ByVal UseCodeset As StringCodesets = StringCodesets.CodeANSI) As String
 			' Variablen
@@ -129,6 +133,8 @@ Namespace Utils
 			Dim bytesRead As Integer
 			Dim theStringBuilder As System.Text.StringBuilder
 			Dim encoding As System.Text.Encoding
+			Dim decoder As System.Text.Decoder
+			Dim chars As Char()
 			' Init
 			ReDim subStrings(512)
 			stringPosition = 0
@@ -146,6 +152,9 @@ Namespace Utils
 				Case StringCodesets.CodeANSI
 					encoding = System.Text.Encoding.Default
 			End Select
+			decoder = encoding.GetDecoder()
+			' Room for a chunk and the bytes carried from the chunk before
+			ReDim chars(encoding.GetMaxCharCount(1024))
 			' Stream zurückspulen
 			theStream.Seek(0, IO.SeekOrigin.Begin)
 			' Dekodierungsschleifen
@@ -159,7 +168,7 @@ Namespace Utils
 				' Stream auslesen
 				bytesRead = theStream.Read(subStrings, 0, stringLength)
 				' Substring schreiben
-				theStringBuilder.Append(encoding.GetString(subStrings, 0, bytesRead))
+				theStringBuilder.Append(chars, 0, decoder.GetChars(subStrings, 0, bytesRead, chars, 0, bytesRead < 512))
 				stringPosition += stringLength
 				' Schleife prüfen
 			Loop Until bytesRead < 512
@@ -169,7 +178,8 @@ Namespace Utils
 
 		''' <summary>
 		''' Decodes the whole array in 2048-byte chunks. For example, 5000 bytes are decoded as
-		''' 2048, 2048 and 904. An empty array gives "" after one zero-length pass.
+		''' 2048, 2048 and 904; a character split between two chunks is carried by the decoder. An
+		''' empty array gives "" after one zero-length pass.
 		''' </summary>
 		Public Function StringDecode(ByVal theByteArray As Byte(), Optional ByVal UseCodeset As StringCodesets = StringCodesets.CodeANSI) As String
 			' Variablen
@@ -177,6 +187,8 @@ Namespace Utils
 			Dim stringLength As Integer
 			Dim decoding As System.Text.Encoding
 			Dim theStringBuilder As System.Text.StringBuilder
+			Dim decoder As System.Text.Decoder
+			Dim chars As Char()
 			' Init
 			stringPosition = 0
 			decoding = System.Text.Encoding.Default
@@ -194,6 +206,9 @@ Namespace Utils
 				Case StringCodesets.CodeANSI
 					decoding = System.Text.Encoding.Default
 			End Select
+			decoder = decoding.GetDecoder()
+			' Room for a chunk and the bytes carried from the chunk before
+			ReDim chars(decoding.GetMaxCharCount(4096))
 			Do
 				' Menge bestimmen
 				If stringPosition <= theByteArray.Length - 2048 Then
@@ -202,7 +217,7 @@ Namespace Utils
 					stringLength = theByteArray.Length - stringPosition
 				End If
 				' Substring schreiben
-				theStringBuilder.Append(decoding.GetString(theByteArray, stringPosition, stringLength))
+				theStringBuilder.Append(chars, 0, decoder.GetChars(theByteArray, stringPosition, stringLength, chars, 0, stringLength < 2048))
 				stringPosition += stringLength
 				' Schleife prüfen
 			Loop Until stringLength < 2048
@@ -505,15 +520,15 @@ Namespace Utils
 			Dim targetFileExt As String
 			Dim targetFileCount As Integer
 			' Init
-			targetFileName = ExtractFilePart(theFileName, FileSubPart.OnlyFile, "\"c)
-			targetFileExt = ExtractFilePart(theFileName, FileSubPart.OnlyExtension, "\"c)
+			targetFileName = ExtractFilePart(theFileName, FileSubPart.OnlyFile, IO.Path.DirectorySeparatorChar)
+			targetFileExt = ExtractFilePart(theFileName, FileSubPart.OnlyExtension, IO.Path.DirectorySeparatorChar)
 			targetFileCount = 0
 			GetFreeTempFile = ""
 			While GetFreeTempFile = ""
 				Try
 					Inc(targetFileCount)
 					' "000" pads to three digits; from 1000 on, the number simply grows longer.
-					GetFreeTempFile = StrAddRight(System.IO.Path.GetTempPath(), "\") & targetFileName & "_" & targetFileCount.ToString("000") & "." & targetFileExt
+					GetFreeTempFile = StrAddRight(System.IO.Path.GetTempPath(), IO.Path.DirectorySeparatorChar) & targetFileName & "_" & targetFileCount.ToString("000") & "." & targetFileExt
 					If IO.File.Exists(GetFreeTempFile) Then
 						If tryDeleteExisting Then
 							' After a successful delete, the name just freed is returned. A delete

@@ -289,7 +289,7 @@ Namespace Utils.Networking
 				RetVal = New StringList
 			Else
 				' we got files
-				Dim TmpNames As String() = Fmessage.Replace(vbCr, "").Split(vbLf)
+				Dim TmpNames As String() = Fmessage.Replace(vbCr, "").Split(New String() {vbLf}, StringSplitOptions.RemoveEmptyEntries)
 				RetVal = StringList.CreateByArray(TmpNames)
 			End If
 
@@ -433,6 +433,8 @@ Namespace Utils.Networking
 					End If
 				End If
 			End If
+			' a download that does not resume replaces the local file's content
+			If StartPos = 0 Then myStream.SetLength(0)
 
 			SendCommand("RETR " & RemoteFileName)
 			If Not ((FResultCode = 150) Or (FResultCode = 125)) Then ThrowDefaultException()

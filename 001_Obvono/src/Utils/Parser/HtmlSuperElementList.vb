@@ -233,7 +233,7 @@ Namespace Utils.Parser
 					End If
 				ElseIf Assigned(mesv.SubElements) Then
 					If SearchRecursive Then
-						mesv.SubElements.RemoveElements(theElementName, True, True)
+						mesv.SubElements.RemoveElements(theElementName, True, PreserveSubElements)
 					End If
 				End If
 			Next
