@@ -10,6 +10,7 @@ Public Class CryptographyTests
         Assert.NotEqual(secret, cipher)
         Assert.Equal(secret, AESEngine.DecryptString(cipher, "short key"))
         Assert.Equal(secret, AESEngine.DecryptString(cipher, "short keyXXXXXXXXXXXXXXXXXXXXXXX"))
+        Assert.Equal("Grüße, 5 €", AESEngine.DecryptString(AESEngine.EncryptString("Grüße, 5 €", "short key"), "short key"))
         Assert.Equal("", AESEngine.DecryptString(cipher, "another key"))
 
         Dim longKey As String = StrDup(32, "k")

@@ -91,6 +91,65 @@ Public Class FtpClientTests
         peer.Stop()
     End Sub
 
+    ''' <summary>
+    ''' A peer for what pyftpdlib does not show: it sends the listing a.txt, b.txt in two parts,
+    ''' and, as the protocol asks, takes RNTO only right after RNFR.
+    ''' </summary>
+    Private Shared Function StartScriptedPeer() As Net.Sockets.TcpListener
+        Dim peer As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        peer.Start()
+        Threading.Tasks.Task.Run(
+            Sub()
+                Using control As Net.Sockets.Socket = peer.AcceptSocket(), commands As New StreamReader(New Net.Sockets.NetworkStream(control))
+                    Dim reply = Sub(line As String) control.Send(Text.Encoding.ASCII.GetBytes(line & vbCrLf))
+                    Dim data As Net.Sockets.TcpListener = Nothing
+                    Dim previous As String = ""
+                    reply("220 Ready")
+                    Dim command As String = commands.ReadLine()
+                    Do Until command Is Nothing
+                        Select Case command.Split(" "c)(0)
+                            Case "USER" : reply("230 Logged in")
+                            Case "PASV"
+                                data = New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+                                data.Start()
+                                Dim port As Integer = CType(data.LocalEndpoint, Net.IPEndPoint).Port
+                                reply("227 Entering Passive Mode (127,0,0,1," & (port >> 8) & "," & (port And 255) & ")")
+                            Case "NLST"
+                                reply("150 Listing")
+                                Using listing As Net.Sockets.Socket = data.AcceptSocket()
+                                    For Each part As String In {"a.txt" & vbCrLf, "b.txt" & vbCrLf}
+                                        Threading.Thread.Sleep(300)
+                                        Try
+                                            listing.Send(Text.Encoding.ASCII.GetBytes(part))
+                                        Catch ex As Net.Sockets.SocketException
+                                        End Try
+                                    Next
+                                End Using
+                                data.Stop()
+                                reply("226 Done")
+                            Case "RNFR" : reply("350 Ready for RNTO")
+                            Case "RNTO" : reply(If(previous.StartsWith("RNFR"), "250 Renamed", "503 Bad sequence of commands"))
+                            Case Else : reply("200 OK")
+                        End Select
+                        previous = command
+                        command = commands.ReadLine()
+                    Loop
+                End Using
+            End Sub)
+        Return peer
+    End Function
+
+    <Fact>
+    Public Sub G5_AListingInPartsIsReadWholeAndRenameFollowsRightAfterItsFrom()
+        Dim peer As Net.Sockets.TcpListener = StartScriptedPeer()
+        Dim client As FtpClient = FtpClient.Create("127.0.0.1", "tester", "", "", 10, CType(peer.LocalEndpoint, Net.IPEndPoint).Port)
+        Assert.Equal({"a.txt", "b.txt"}, client.GetFileList("").Cast(Of String))
+        client.RenameFile("a.txt", "c.txt")
+        Assert.Contains("already exists", Assert.ThrowsAny(Of Exception)(Sub() client.RenameFile("a.txt", "b.txt")).Message)
+        client.Quit()
+        peer.Stop()
+    End Sub
+
     <Fact>
     Public Sub G5_RefusalsRaiseFTPClientExceptionWithTheServersCode()
         Assert.Equal(530, Assert.Throws(Of FTPClientException)(Sub() FtpClient.Create("127.0.0.1", "tester", "wrong", "", 10, Server.Port)).FTPResultCode)

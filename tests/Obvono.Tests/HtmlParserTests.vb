@@ -33,12 +33,18 @@ Public Class HtmlParserTests
         Assert.Equal("NormalElement:p StreamOnly: SuperElement:b", Describe(unclosed))
         Assert.Null(unclosed(0).SubElements)
 
-        Dim blocks As HtmlSuperElementList = HtmlSuperElementList.Create("<script>if (a<b) x();</script><!-- note --><% asp %>text<? php ?><% open")
-        Assert.Equal("ClientScript:script NormalElement:!-- ServerScriptASP: StreamOnly: ServerScriptPHP: ServerScriptASP:", Describe(blocks))
+        Dim blocks As HtmlSuperElementList = HtmlSuperElementList.Create("<script>if (a<b) x();</script><!-- note --><% asp %>text<? php ?><!DOCTYPE html><% open")
+        Assert.Equal("ClientScript:script HTMLComment: ServerScriptASP: StreamOnly: ServerScriptPHP: HTMLComment: ServerScriptASP:", Describe(blocks))
         Assert.Equal("<script>if (a<b) x();</script>", blocks(0).GetStream())
-        Assert.Equal("<!-- note -->", blocks(1).SourceStream)
+        Assert.Equal("<!-- note -->", blocks(1).GetStream())
+        Assert.Equal("<!DOCTYPE html>", blocks(5).GetStream())
         Assert.Equal("<? php ?>", blocks(4).GetStream())
-        Assert.Equal("<% open%>", blocks(5).SourceStream)
+        Assert.Equal("<% open%>", blocks(6).SourceStream)
+
+        Dim multiLine As HtmlSuperElementList = HtmlSuperElementList.Create("<div" & vbCrLf & "class=a><div" & vbLf & "id=b>in</div></div>")
+        Assert.Equal("SuperElement:div", Describe(multiLine))
+        Assert.Equal("a", multiLine(0).ReadTag("class"))
+        Assert.Equal("SuperElement:div", Describe(multiLine(0).SubElements))
     End Sub
 
     <Fact>
@@ -57,6 +63,9 @@ Public Class HtmlParserTests
         Dim nested As HtmlSuperElementList = HtmlSuperElementList.Create("<p>Hello <b>bold <i>deep</i></b> world</p>")
         nested.RemoveElements("i", True, False)
         Assert.Equal("<p>Hello <b>bold </b> world</p>", nested.GetStream())
+        Dim sameInside As HtmlSuperElementList = HtmlSuperElementList.Create("<b>a<b>b<b>c</b></b></b>")
+        sameInside.RemoveElements("b")
+        Assert.Equal("abc", sameInside.GetStream())
 
         Dim empty As HtmlSuperElementList = HtmlSuperElementList.Create("<div><p></p></div><b>x</b><p> </p>")
         empty.RemoveEmptyElements()
@@ -77,6 +86,7 @@ Public Class HtmlParserTests
         bold.DeleteTag("class")
         list(0).EditTag("id", "ignored")
         Assert.Equal("Hello <b id=""b"" title=""t"">bold <i>it</i></b><br> tail", list.GetStream())
+        Assert.Equal("<a onclick=""say(&quot;hi&quot;)"">x</a>", HtmlSuperElementList.Create("<a onclick='say(""hi"")'>x</a>").GetStream())
 
         bold.ShadowElement = HtmlSuperElement.Create("<u>shown</u>")
         Assert.Equal("Hello <u>shown</u><br> tail", list.GetDisplay())

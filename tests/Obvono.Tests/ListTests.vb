@@ -48,6 +48,11 @@ Public Class ListTests
         Assert.Equal("e,f", Names(list))
         Assert.Equal(1, list.IndexOf("f"))
 
+        list(0) = Named("g")
+        Assert.Equal(0, list.IndexOf("g"))
+        Assert.Equal(-1, list.Add(Named("g")))
+        Assert.Equal(2, list.Add(Named("e")))
+
         list.Clear()
         Assert.Equal(0, list.Add(Named("a")))
     End Sub
@@ -108,7 +113,9 @@ Public Class ListTests
 
         list.Add(New INIValue() With {.Name = "ini"})
         Assert.Equal("ini", Names(list.GetFilteredList(GetType(INIValue))))
-        Assert.Throws(Of EntryPointNotFoundException)(Sub() Call New ObjBaseList().Clone())
+        Dim typed As New ObjBaseList(Of NamedString)(True) From {Named("a"), Named("b")}
+        Assert.IsType(Of ObjBaseList(Of NamedString))(typed.Clone())
+        Assert.Equal("a,b", Names(typed.Intersect(typed)))
 
         list.MoveDown(0, 2)
         Assert.Equal("c,b,a,ini", Names(list))

@@ -63,7 +63,7 @@ Public Class UpdaterClientTests
     End Sub
 
     <Fact>
-    Public Sub U4_ClosingDuringTheUpdateAsksAndNoKeepsTheWindow()
+    Public Sub U4_ClosingDuringTheUpdateAsksNoKeepsTheWindowAndYesStopsIt()
         ' A server that takes the call and never answers keeps the update running.
         Dim silent As New TcpListener(Net.IPAddress.Loopback, 0)
         silent.Start()
@@ -81,6 +81,25 @@ Public Class UpdaterClientTests
             Assert.Contains("Realy abort current Update Procedure?", answerer.Texts(0))
         End Using
         silent.Stop()
+
+        ' Yes while the files come in: the update stops and writes nothing. Its window runs beside
+        ' a main window of the test, which closes after ten seconds or when the program exits.
+        Dim fileName As String = "aborted-" & Guid.NewGuid().ToString("N") & ".txt"
+        Dim aborted As New FrmUpdater() With {.ServerUrl = Server.Url, .ApplicationID = Server.AddApplication("2.0.0.0", fileName, "next-" & fileName)}
+        Dim main As New Form()
+        AddHandler main.Load, Sub() aborted.Show()
+        Dim asked As Boolean = False
+        Using answerer As New MessageBoxAnswerer("Yes")
+            RunForm(main, Function()
+                              If Not asked AndAlso aborted.TxtStatus.Text.Contains("Downloading File") Then
+                                  asked = True
+                                  aborted.Close()
+                              End If
+                              Return False
+                          End Function, 10)
+        End Using
+        Assert.True(asked AndAlso aborted.IsDisposed, "the window was not closed")
+        Assert.False(File.Exists(Path.Combine(Path.GetDirectoryName(GetType(FrmUpdater).Assembly.Location), fileName)), "the aborted update wrote its files")
     End Sub
 
     <Fact>

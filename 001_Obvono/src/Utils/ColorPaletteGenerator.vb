@@ -11,6 +11,7 @@ Namespace Utils
             Dim Clases As ColorPaletteGenerator
             Dim T As New Bitmap(1, 1, PixelFormat.Format8bppIndexed)
             Dim tmpPalette As ColorPalette = T.Palette
+            T.Dispose()
 
             Dim X As Integer, Y As Integer
 

@@ -66,6 +66,7 @@ Namespace Utils
             End Get
             Set(ByVal newItem As IObjListItem)
                 MyBase.Item(index) = newItem
+                If Assigned(FNameHashes) Then RebuildHash()
                 RaiseHasChanged()
             End Set
         End Property
@@ -306,8 +307,8 @@ Namespace Utils
             Dim AtLeastOneTimeFound As Boolean = False
             For i As Integer = 0 To listToRemove.Count - 1
                 ' Matches by object, not by name, and removes only the first occurrence of each
-                ' object. The base calls raise no event, so HasChanged fires at most once for the
-                ' whole list.
+                ' object. MyBase.Remove goes through RemoveAt, which keeps the name index and
+                ' raises HasChanged for each removed item.
                 If MyBase.Contains(listToRemove.Item(i)) Then
                     MyBase.Remove(listToRemove.Item(i))
                     AtLeastOneTimeFound = True
@@ -474,8 +475,8 @@ Namespace Utils
 
         Public Function Intersect(ByVal withList As ObjBaseList) As ObjBaseList
             ' Unlike CreateEmptyClone, this copies no settings. The result gets only what a
-            ' constructor without parameters sets up.
-            Dim aClone As ObjBaseList = CType(Me.GetType.GetConstructor(Type.EmptyTypes).Invoke(Nothing), ObjBaseList)
+            ' constructor called without arguments sets up.
+            Dim aClone As ObjBaseList = CType(Activator.CreateInstance(Me.GetType, DefaultConstructorBinding, Nothing, Nothing, Nothing), ObjBaseList)
             ' Loops over the smaller list and looks names up in the other one, using that list's
             ' case rule. Result items and their order come from the looped list, which is withList
             ' when the counts are equal.
@@ -581,6 +582,8 @@ Namespace Utils
             End Try
         End Sub
 
+        Private Const DefaultConstructorBinding As System.Reflection.BindingFlags = System.Reflection.BindingFlags.CreateInstance Or System.Reflection.BindingFlags.Public Or System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.OptionalParamBinding
+
         ''' <summary>
         ''' Returns an empty list of the same runtime type with this list's case and monitoring
         ''' settings. It gets an empty index only when this list has one.
@@ -588,10 +591,10 @@ Namespace Utils
         Protected Function CreateEmptyClone(ByVal callingOperationName As String) As ObjBaseList
             Dim aClone As ObjBaseList
             Try
-                ' Needs a constructor with no parameters on the concrete type; a constructor whose
-                ' parameters are all Optional does not count. Any failure here is reported as
-                ' EntryPointNotFoundException.
-                aClone = CType(Activator.CreateInstance(Me.GetType), ObjBaseList)
+                ' Needs a public constructor on the concrete type that can be called without
+                ' arguments, one whose parameters are all Optional included. Any failure here is
+                ' reported as EntryPointNotFoundException.
+                aClone = CType(Activator.CreateInstance(Me.GetType, DefaultConstructorBinding, Nothing, Nothing, Nothing), ObjBaseList)
                 aClone.FCaseSensitive = FCaseSensitive
                 aClone.FMonitorChanges = FMonitorChanges
                 If Assigned(FNameHashes) Then

@@ -248,9 +248,9 @@ Public Class ApplicationUpdater
                 Dim applicationDirectory = fiApplicationAssembly.DirectoryName
                 Dim updaterClientFilename As String = Path.Combine(applicationDirectory, cUpdateExeFile)
 
-                Dim fsUpdaterClient As FileStream = File.Create(updaterClientFilename)
-                CopyStream(Me.GetType.Assembly.GetManifestResourceStream(Me.GetType, cUpdateExeFile), fsUpdaterClient)
-                fsUpdaterClient.Close()
+                Using fsUpdaterClient As FileStream = File.Create(updaterClientFilename), resUpdaterClient As Stream = Me.GetType.Assembly.GetManifestResourceStream(Me.GetType, cUpdateExeFile)
+                    CopyStream(resUpdaterClient, fsUpdaterClient)
+                End Using
 
                 'execute the wraper with two params
 

@@ -76,6 +76,10 @@ Public Class FrmUpdater
 
             For Index As Integer = 0 To FFiles.Length - 1
                 SetState("Downloading File " & FFiles(Index).FileName & " (" & FFiles(Index).Size.ToString("#,##0") & " bytes)", CInt(15 + (80 / FFiles.Length) * Index))
+                If Not FIsInProccess Then 'Aborted by the user
+                    Close()
+                    Exit Sub
+                End If
                 ReadFileStream(DwnUrl & FFiles(Index).FileGuid.ToString("D"), Index)
             Next
             FinalizeUpdate()
@@ -129,6 +133,10 @@ Public Class FrmUpdater
     Private Sub FinalizeUpdate()
         BtnCancel.Enabled = False
         SetState("Download complete, writing files", 95)
+        If Not FIsInProccess Then 'Aborted by the user
+            Close()
+            Exit Sub
+        End If
 
         Try
             For Index As Integer = 0 To FFiles.Length - 1
@@ -205,6 +213,12 @@ Public Class FrmUpdater
     Private Sub FrmUpdater_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If FIsInProccess Then
             If MsgBox("Realy abort current Update Procedure?", MsgBoxStyle.Question + MsgBoxStyle.YesNo) = MsgBoxResult.No Then
+                e.Cancel = True
+                Exit Sub
+            End If
+            FIsInProccess = False
+            'While the files come in, the download loop stops and closes the window itself
+            If Assigned(FFileStreams) Then
                 e.Cancel = True
                 Exit Sub
             End If

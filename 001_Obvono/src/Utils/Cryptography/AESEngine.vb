@@ -37,7 +37,7 @@ Namespace Utils.Cryptography
 
             vstrTextToBeEncrypted = StripNullCharacters(vstrTextToBeEncrypted)
 
-            Dim bytPlainText() As Byte = Encoding.ASCII.GetBytes(vstrTextToBeEncrypted.ToCharArray)
+            Dim bytPlainText() As Byte = Encoding.UTF8.GetBytes(vstrTextToBeEncrypted.ToCharArray)
 
             intLength = Len(strTempKey)
 
@@ -132,7 +132,7 @@ Namespace Utils.Cryptography
                 msDecrypt.Close()
                 csDecrypt.Close()
 
-                rv = StripNullCharacters(Encoding.ASCII.GetString(bytPlainText))
+                rv = StripNullCharacters(Encoding.UTF8.GetString(bytPlainText))
 
             Catch
             End Try

@@ -268,7 +268,10 @@ Namespace Utils.Networking
 			' request file list
 			SendCommand("NLST " & FileMask)
 			' check for success
-			If Not ((FResultCode = 150) Or (FResultCode = 125)) Then ThrowDefaultException()
+			If Not ((FResultCode = 150) Or (FResultCode = 125)) Then
+				FTPDataSocket.Close()
+				ThrowDefaultException()
+			End If
 
 			Fmessage = ""
 			Dim ProcessExit As Date = Now.AddSeconds(FTimeoutSeconds)
@@ -277,7 +280,7 @@ Namespace Utils.Networking
 				BytesTransferred = FTPDataSocket.Receive(FBuffer, FBuffer.Length, SocketFlags.None)
 				Fmessage &= FEncoding.GetString(FBuffer, 0, BytesTransferred)
 
-				If BytesTransferred < FBuffer.Length Then Exit Do
+				If BytesTransferred <= 0 Then Exit Do
 
 				Threading.Thread.Sleep(10)
 			Loop
@@ -345,12 +348,11 @@ Namespace Utils.Networking
 		Public Sub RenameFile(ByVal oldFileName As String, ByVal newFileName As String, Optional ByVal OverwriteTarget As Boolean = False)
 			If Not FIsConnected Then OpenConnection()
 
-			SendCommand("RNFR " & oldFileName)
-			If FResultCode <> 350 Then ThrowDefaultException()
-
 			If (Not OverwriteTarget) AndAlso (GetFileList.IndexOf(newFileName) > -1) Then
 				Throw New Exception("File '" & newFileName & "' already exists")
 			Else
+				SendCommand("RNFR " & oldFileName)
+				If FResultCode <> 350 Then ThrowDefaultException()
 				SendCommand("RNTO " & newFileName)
 				If FResultCode <> 250 Then ThrowDefaultException()
 			End If
@@ -437,7 +439,11 @@ Namespace Utils.Networking
 			If StartPos = 0 Then myStream.SetLength(0)
 
 			SendCommand("RETR " & RemoteFileName)
-			If Not ((FResultCode = 150) Or (FResultCode = 125)) Then ThrowDefaultException()
+			If Not ((FResultCode = 150) Or (FResultCode = 125)) Then
+				myStream.Close()
+				FTPDataSocket.Close()
+				ThrowDefaultException()
+			End If
 			Dim ProcessExit As Date = Now.AddHours(1)
 			Do Until ProcessExit <= Now
 				FBytes = FTPDataSocket.Receive(FBuffer, FBuffer.Length, SocketFlags.None)
@@ -464,7 +470,10 @@ Namespace Utils.Networking
 			' start download
 			Dim FTPDataSocket As Socket = CreateDataSocket()
 			SendCommand("RETR " & RemoteFileName)
-			If Not ((FResultCode = 150) Or (FResultCode = 125)) Then ThrowDefaultException()
+			If Not ((FResultCode = 150) Or (FResultCode = 125)) Then
+				FTPDataSocket.Close()
+				ThrowDefaultException()
+			End If
 			Dim ProcessExit As Date = Now.AddHours(1)
 			Do Until ProcessExit <= Now
 				FBytes = FTPDataSocket.Receive(FBuffer, FBuffer.Length, SocketFlags.None)
@@ -478,7 +487,8 @@ Namespace Utils.Networking
 			ReadResponse()
 			If (FResultCode <> 226) And (FResultCode <> 250) Then ThrowDefaultException()
 
-			' deliver
+			' deliver from its start
+			RetVal.Position = 0
 			Return RetVal
 		End Function
 
@@ -526,7 +536,11 @@ Namespace Utils.Networking
 			End If
 
 			SendCommand("STOR " & RemoteFileName)
-			If Not ((FResultCode = 125) Or (FResultCode = 150)) Then ThrowDefaultException()
+			If Not ((FResultCode = 125) Or (FResultCode = 150)) Then
+				myStream.Close()
+				FTPDataSocket.Close()
+				ThrowDefaultException()
+			End If
 			Dim ProcessExit As Date = Now.AddHours(1)
 			Do Until ProcessExit <= Now
 				FBytes = myStream.Read(FBuffer, 0, FBuffer.Length)
@@ -552,7 +566,10 @@ Namespace Utils.Networking
 			Dim FTPDataSocket As Socket = CreateDataSocket()
 
 			SendCommand("STOR " & RemoteFileName)
-			If Not ((FResultCode = 125) Or (FResultCode = 150)) Then ThrowDefaultException()
+			If Not ((FResultCode = 125) Or (FResultCode = 150)) Then
+				FTPDataSocket.Close()
+				ThrowDefaultException()
+			End If
 			Dim ProcessExit As Date = Now.AddHours(1)
 
 			theStream.Seek(0, SeekOrigin.Begin)
@@ -588,7 +605,7 @@ Namespace Utils.Networking
 			Dim jmyEndPoint As IPEndPoint
 			Try
 				FClientSocket = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
-				jmyServerAddress = Dns.GetHostEntry(Fserver).AddressList(0)
+				jmyServerAddress = Array.Find(Dns.GetHostEntry(Fserver).AddressList, Function(a) a.AddressFamily = AddressFamily.InterNetwork)
 				jmyEndPoint = New IPEndPoint(jmyServerAddress, FPort)
 				FClientSocket.Connect(jmyEndPoint)
 			Catch ex As Exception
@@ -643,7 +660,7 @@ Namespace Utils.Networking
 		''' </summary>
 		Private Sub CloseConnection()
 			If Assigned(FClientSocket) Then
-				If FClientSocket.Connected Then FClientSocket.Close()
+				FClientSocket.Close()
 				FClientSocket = Nothing
 			End If
 			FPending = ""
@@ -764,7 +781,7 @@ Namespace Utils.Networking
 				Dim jmyEndPoint As New IPEndPoint(Dns.GetHostEntry(strIP).AddressList(0), intPort)
 				RetData.Connect(jmyEndPoint)
 			Catch ex As Exception
-				If Assigned(RetData) AndAlso RetData.Connected Then RetData.Close()
+				If Assigned(RetData) Then RetData.Close()
 				Throw New Exception("Can't connect to remote server", ex)
 			End Try
 
@@ -792,7 +809,7 @@ Namespace Utils.Networking
 		''' creates an exception corresponding to resulting string
 		''' </summary>
 		Private Sub ThrowDefaultException()
-			Throw New FTPClientException("FTPClient Runtime Error: " & Fresult.Substring(4), FResultCode)
+			Throw New FTPClientException("FTPClient Runtime Error: " & Mid(Fresult, 5), FResultCode)
 		End Sub
 
 #End Region

@@ -226,6 +226,8 @@ Namespace Utils.Parser
 					Me.RemoveItem(msc - mecv)
 					If Assigned(mesv.SubElements) Then
 						If PreserveSubElements Then
+							' promoted elements land behind this loop's position, so they are cleared first
+							If SearchRecursive Then mesv.SubElements.RemoveElements(theElementName, True, True)
 							For mscv = 0 To mesv.SubElements.Count - 1
 								Me.AddItem(mesv.SubElements(mscv), msc - mecv + mscv)
 							Next

@@ -120,6 +120,14 @@ Class HtmlSuperElement
             If Pos2 = -1 Then Pos2 = stream.Length
             FElementType = ZalrazoHtmlelementTypes.ServerScriptPHP
             FSourceStream = stream.Substring(0, Pos2) + "?>"
+        ElseIf Pos1 = 0 AndAlso stream.Length > 2 AndAlso stream.Substring(0, 2) = "<!" Then
+            'Comment or declaration, kept as written
+            Dim EndMark As String = If(stream.StartsWith("<!--", StringComparison.Ordinal), "-->", ">")
+            Pos2 = stream.IndexOf(EndMark, 2)
+            ' Same rule as the ASP branch, with the end mark.
+            If Pos2 = -1 Then Pos2 = stream.Length
+            FElementType = ZalrazoHtmlelementTypes.HTMLComment
+            FSourceStream = stream.Substring(0, Pos2) + EndMark
         Else
             If Pos1 > -1 Then
                 'Not found -1
@@ -135,7 +143,7 @@ Class HtmlSuperElement
             ' is text.
             If Pos1 = 0 AndAlso Pos2 > -1 Then
                 Stream2Parse = stream.Substring(0, Pos2 + 1)
-                MyBase.ParseStream(Stream2Parse)
+                ParseStream = MyBase.ParseStream(Stream2Parse)
                 ' Name comes back lowercase from the base parse, so the end tag is searched in a
                 ' lowered copy. The positions found there are applied to the original stream,
                 ' which assumes lowering keeps the length.
@@ -357,10 +365,10 @@ Class HtmlSuperElement
                     Pos = theHtmlStr.IndexOf("<" & theElementName, Pos + 1)
                     Found = (Pos < SubPos AndAlso Pos > -1)
                     If Found Then
-                        ' Only "<name" followed by a space or ">" counts, so "<bold" is not taken
-                        ' as an opening "<b".
+                        ' Only "<name" followed by a space, a line break or ">" counts, so "<bold" is
+                        ' not taken as an opening "<b".
                         CheckFollow = theHtmlStr.Substring(Pos + 1 + theElementName.Length, 1)
-                        If CheckFollow = " " OrElse CheckFollow = ">" Then ObvonoGlobal.Inc(ElementStartCount, 1)
+                        If CheckFollow = " " OrElse CheckFollow = vbLf OrElse CheckFollow = vbCr OrElse CheckFollow = ">" Then ObvonoGlobal.Inc(ElementStartCount, 1)
                     End If
                 Loop While Found
                 Pos = SubPos + 1
@@ -372,11 +380,12 @@ Class HtmlSuperElement
 
 
     ''' <summary>
-    ''' Text and server script parts stay raw text. Every other type is handled as a tag with
-    ''' attributes.
+    ''' Text, comments and server script parts stay raw text. Every other type is handled as a tag
+    ''' with attributes.
     ''' </summary>
     Private Function IsClientHtml() As Boolean
         If FElementType = ZalrazoHtmlelementTypes.StreamOnly OrElse _
+            FElementType = ZalrazoHtmlelementTypes.HTMLComment OrElse _
             FElementType = ZalrazoHtmlelementTypes.ServerScriptASP OrElse _
             FElementType = ZalrazoHtmlelementTypes.ServerScriptPHP Then
             Return False
@@ -482,8 +491,8 @@ Class HtmlElement
         HTMLTags.Clear()
 
         'Einzeiliger html code
-        SimpleTagStream = SimpleTagStream.Replace(vbLf, "").Replace(vbCr, "")
-        ' Line breaks are removed above, so a tag spread over several lines parses as one. Returns
+        SimpleTagStream = SimpleTagStream.Replace(vbLf, " ").Replace(vbCr, " ")
+        ' Line breaks become spaces above, so a tag spread over several lines parses as one. Returns
         ' True only if the text starts with "<" and ends with ">". An empty stream makes Substring
         ' throw.
         ParseStream = SimpleTagStream.Substring(0, 1) = "<" And SimpleTagStream.Substring(SimpleTagStream.Length - 1, 1) = ">"
@@ -512,8 +521,9 @@ Class HtmlElement
         For i = 0 To HTMLTags.Count - 1
             AktTag = HTMLTags(i)
             ' Every value is written in double quotes after its own quotes are stripped, so 'x'
-            ' and x both come out as "x". A valueless attribute comes out as name="name".
-            Result &= " " & AktTag.Name & "=""" & AktTag.QuotelessValue & """"
+            ' and x both come out as "x", and a double quote inside as &quot;. A valueless
+            ' attribute comes out as name="name".
+            Result &= " " & AktTag.Name & "=""" & AktTag.QuotelessValue.Replace("""", "&quot;") & """"
         Next
         Return Result & ">"
     End Function

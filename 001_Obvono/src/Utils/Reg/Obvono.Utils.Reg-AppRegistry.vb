@@ -34,6 +34,7 @@ Class AppRegistry
         If Not ObvonoGlobal.Assigned(AppKey) Then
             If allowWriteAccess Then AppKey = RootKey.CreateSubKey("SOFTWARE\" & FCompany & "\" & FApplication)
         End If
+        RootKey.Close()
         Return AppKey
     End Function
 
@@ -48,6 +49,7 @@ Class AppRegistry
             If Not ObvonoGlobal.Assigned(AppKey) Then
                 If allowWriteAccess Then AppKey = RootKey.CreateSubKey(subPath)
             End If
+            RootKey.Close()
         End If
         Return AppKey
     End Function
@@ -64,7 +66,7 @@ Class AppRegistry
         ' here. An empty subPath addresses the application key itself.
         If Not subPath = "" Then subPath = ObvonoGlobal.StrTrimmRight(ObvonoGlobal.StrAddLeft(subPath, "\"), "\", False)
 
-        Dim AppKey As RegistryKey
+        Dim AppKey As RegistryKey = Nothing
         Try
             AppKey = RootKey.OpenSubKey("SOFTWARE\" & FCompany & "\" & FApplication & subPath, False)
             ' CStr turns non-string values such as DWORDs into text. A missing key or value, and
@@ -73,6 +75,9 @@ Class AppRegistry
             Return defaultValue
         Catch e As Exception
             Return defaultValue
+        Finally
+            If ObvonoGlobal.Assigned(AppKey) Then AppKey.Close()
+            RootKey.Close()
         End Try
     End Function
 
@@ -90,6 +95,8 @@ Class AppRegistry
         Dim AppKey As RegistryKey = RootKey.OpenSubKey("SOFTWARE\" & FCompany & "\" & FApplication & subPath, True)
         If Not ObvonoGlobal.Assigned(AppKey) Then AppKey = RootKey.CreateSubKey("SOFTWARE\" & FCompany & "\" & FApplication & subPath)
         AppKey.SetValue(valueName, value)
+        AppKey.Close()
+        RootKey.Close()
     End Sub
 
 
@@ -104,7 +111,12 @@ Class AppRegistry
         If ObvonoGlobal.Assigned(AppKey) Then
             ' DeleteSubKeyTree throws if keyName does not exist under this key. A missing parent
             ' key is skipped.
-            AppKey.DeleteSubKeyTree(keyName)
+            Try
+                AppKey.DeleteSubKeyTree(keyName)
+            Finally
+                AppKey.Close()
+                RootKey.Close()
+            End Try
         End If
     End Sub
 

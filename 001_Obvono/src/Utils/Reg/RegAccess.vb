@@ -20,11 +20,12 @@ Namespace Utils.Reg
                     subKey = rootKey.CreateSubKey(Path)
                 End If
                 subKey.SetValue(Name, Value)
-                subKey.Close()
-                rootKey.Close()
                 Return True
             Catch ex As Exception
                 Return False
+            Finally
+                If subKey IsNot Nothing Then subKey.Close()
+                If rootKey IsNot Nothing Then rootKey.Close()
             End Try
         End Function
 

@@ -2,21 +2,23 @@ Imports Microsoft.Win32
 Namespace Utils.Reg
 Friend Class RegAccess
     Public Shared Function SetValue(ByVal RegRoot As RegistryHive, ByVal Path As String, ByVal Name As String, ByVal Value As Object, Optional CreateKeyIfNotExist As Boolean = True) As Boolean
+        Dim KeyRoot, Key As RegistryKey
         Try
-            Dim KeyRoot As RegistryKey = RegistryKey.OpenBaseKey(RegRoot, RegistryView.Default)
-            Dim Key As RegistryKey = KeyRoot.OpenSubKey(Path, True)
+            KeyRoot = RegistryKey.OpenBaseKey(RegRoot, RegistryView.Default)
+            Key = KeyRoot.OpenSubKey(Path, True)
             If Key Is Nothing Then
                 ' With creation off, a missing key returns False and writes nothing.
                 If Not CreateKeyIfNotExist Then Return False
                 Key = KeyRoot.CreateSubKey(Path)
             End If
             Key.SetValue(Name, Value)
-            Key.Close()
-            KeyRoot.Close()
             Return True
 
         Catch ex As Exception
             Return False
+        Finally
+            If Key IsNot Nothing Then Key.Close()
+            If KeyRoot IsNot Nothing Then KeyRoot.Close()
         End Try
 
     End Function
