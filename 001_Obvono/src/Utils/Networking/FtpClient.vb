@@ -464,7 +464,6 @@ Namespace Utils.Networking
 		''' <returns>a memory stream</returns>
 		Public Function DownloadStream(ByVal RemoteFileName As String) As IO.MemoryStream
 			Dim RetVal As New MemoryStream()
-			Dim StartPos As Integer = 0
 			If Not FIsConnected Then OpenConnection()
 
 			' start download
@@ -560,7 +559,6 @@ Namespace Utils.Networking
 		''' <param name="theStream">stream to upload</param>
 		''' <param name="RemoteFileName">remote file name</param>
 		Public Sub UploadStream(ByVal theStream As IO.Stream, ByVal RemoteFileName As String)
-			Dim StartPos As Integer = 0
 			If Not FIsConnected Then OpenConnection()
 
 			Dim FTPDataSocket As Socket = CreateDataSocket()
@@ -600,18 +598,16 @@ Namespace Utils.Networking
 		''' open FtpClientSocket connection and wait for OK
 		''' </summary>
 		Private Sub OpenConnection()
-			Dim jmyEx As Exception
-			Dim jmyServerAddress As IPAddress
-			Dim jmyEndPoint As IPEndPoint
+			Dim myServerAddress As IPAddress
+			Dim myEndPoint As IPEndPoint
 			Try
 				FClientSocket = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
-				jmyServerAddress = Array.Find(Dns.GetHostEntry(Fserver).AddressList, Function(a) a.AddressFamily = AddressFamily.InterNetwork)
-				jmyEndPoint = New IPEndPoint(jmyServerAddress, FPort)
-				FClientSocket.Connect(jmyEndPoint)
+				myServerAddress = Array.Find(Dns.GetHostEntry(Fserver).AddressList, Function(a) a.AddressFamily = AddressFamily.InterNetwork)
+				myEndPoint = New IPEndPoint(myServerAddress, FPort)
+				FClientSocket.Connect(myEndPoint)
 			Catch ex As Exception
-				jmyEx = ex
 				CloseConnection()
-				Throw New Exception("Couldn't connect to remote server '" & Fserver & "'", jmyEx)
+				Throw New Exception("Couldn't connect to remote server '" & Fserver & "'", ex)
 			End Try
 
 			ReadResponse()
@@ -778,8 +774,8 @@ Namespace Utils.Networking
 
 			Try
 				RetData = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
-				Dim jmyEndPoint As New IPEndPoint(Dns.GetHostEntry(strIP).AddressList(0), intPort)
-				RetData.Connect(jmyEndPoint)
+				Dim myEndPoint As New IPEndPoint(Dns.GetHostEntry(strIP).AddressList(0), intPort)
+				RetData.Connect(myEndPoint)
 			Catch ex As Exception
 				If Assigned(RetData) Then RetData.Close()
 				Throw New Exception("Can't connect to remote server", ex)
