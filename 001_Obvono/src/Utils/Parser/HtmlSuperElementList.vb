@@ -199,14 +199,14 @@ Namespace Utils.Parser
 		''' removes empty elements
 		''' </summary>
 		Public Sub RemoveEmptyElements()
-			Dim msc As Integer = Me.Count
-			Dim mecv As Integer
-			Dim mesv As HtmlSuperElement
-			For mecv = 1 To msc
-				mesv = Me(msc - mecv)
-				If Assigned(mesv.SubElements) Then
-					mesv.SubElements.RemoveEmptyElements()
-					If mesv.SubElements.Count = 0 Then Me.RemoveItem(msc - mecv)
+			Dim ElementCount As Integer = Me.Count
+			Dim I As Integer
+			Dim Element As HtmlSuperElement
+			For I = 1 To ElementCount
+				Element = Me(ElementCount - I)
+				If Assigned(Element.SubElements) Then
+					Element.SubElements.RemoveEmptyElements()
+					If Element.SubElements.Count = 0 Then Me.RemoveItem(ElementCount - I)
 				End If
 			Next
 		End Sub
@@ -216,26 +216,26 @@ Namespace Utils.Parser
 		''' </summary>
 		''' <param name="theElementName">new element's name</param>
 		Public Sub RemoveElements(ByVal theElementName As String, Optional ByVal SearchRecursive As Boolean = True, Optional ByVal PreserveSubElements As Boolean = True)
-			Dim msc As Integer = Me.Count
-			Dim mecv As Integer
-			Dim mesv As HtmlSuperElement
-			Dim mscv As Integer
-			For mecv = 1 To msc
-				mesv = Me(msc - mecv)
-				If mesv.Name = theElementName.ToLower Then
-					Me.RemoveItem(msc - mecv)
-					If Assigned(mesv.SubElements) Then
+			Dim ElementCount As Integer = Me.Count
+			Dim I As Integer
+			Dim Element As HtmlSuperElement
+			Dim SubIndex As Integer
+			For I = 1 To ElementCount
+				Element = Me(ElementCount - I)
+				If Element.Name = theElementName.ToLower Then
+					Me.RemoveItem(ElementCount - I)
+					If Assigned(Element.SubElements) Then
 						If PreserveSubElements Then
 							' promoted elements land behind this loop's position, so they are cleared first
-							If SearchRecursive Then mesv.SubElements.RemoveElements(theElementName, True, True)
-							For mscv = 0 To mesv.SubElements.Count - 1
-								Me.AddItem(mesv.SubElements(mscv), msc - mecv + mscv)
+							If SearchRecursive Then Element.SubElements.RemoveElements(theElementName, True, True)
+							For SubIndex = 0 To Element.SubElements.Count - 1
+								Me.AddItem(Element.SubElements(SubIndex), ElementCount - I + SubIndex)
 							Next
 						End If
 					End If
-				ElseIf Assigned(mesv.SubElements) Then
+				ElseIf Assigned(Element.SubElements) Then
 					If SearchRecursive Then
-						mesv.SubElements.RemoveElements(theElementName, True, PreserveSubElements)
+						Element.SubElements.RemoveElements(theElementName, True, PreserveSubElements)
 					End If
 				End If
 			Next
@@ -247,18 +247,18 @@ Namespace Utils.Parser
 		''' <param name="oldElementName">old element's name to search</param>
 		''' <param name="newElementName">new element's name</param>
 		Public Sub ReplaceElements(ByVal oldElementName As String, ByVal newElementName As String, Optional ByVal SearchRecursive As Boolean = True)
-			Dim msc As Integer = Me.Count
-			Dim mecv As Integer
-			Dim mesv As HtmlSuperElement
+			Dim ElementCount As Integer = Me.Count
+			Dim I As Integer
+			Dim Element As HtmlSuperElement
 			'' do the part for my cells
-			For mecv = 0 To msc - 1
-				mesv = Me(mecv)
-				If mesv.Name = oldElementName.ToLower Then
-					mesv.Name = newElementName.ToLower
+			For I = 0 To ElementCount - 1
+				Element = Me(I)
+				If Element.Name = oldElementName.ToLower Then
+					Element.Name = newElementName.ToLower
 				End If
-				If Assigned(mesv.SubElements) Then
+				If Assigned(Element.SubElements) Then
 					If SearchRecursive Then
-						mesv.SubElements.ReplaceElements(oldElementName, newElementName, True)
+						Element.SubElements.ReplaceElements(oldElementName, newElementName, True)
 					End If
 				End If
 			Next
@@ -272,14 +272,14 @@ Namespace Utils.Parser
 			' init list
 			Me.Clear()
 			' init starting values
-			Dim mecv As Integer = 0
-			Dim mesv As HtmlSuperElement
-			Dim mesvtmp As String
-			Do While mecv < htmlStream.Length
-				mesvtmp = htmlStream.Substring(mecv, htmlStream.Length - mecv)
-				mesv = HtmlSuperElement.Create(mesvtmp)
-				mecv += mesv.SourceStream.Length
-				If mesv.HasDataToStore Then Me.AddItem(mesv, -1)
+			Dim Pos As Integer = 0
+			Dim Element As HtmlSuperElement
+			Dim RestStream As String
+			Do While Pos < htmlStream.Length
+				RestStream = htmlStream.Substring(Pos, htmlStream.Length - Pos)
+				Element = HtmlSuperElement.Create(RestStream)
+				Pos += Element.SourceStream.Length
+				If Element.HasDataToStore Then Me.AddItem(Element, -1)
 			Loop
 		End Sub
 
