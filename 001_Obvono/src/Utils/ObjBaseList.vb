@@ -248,17 +248,17 @@ Namespace Utils
         Sub RemoveDublicates()
             ' Keys are the names exactly as stored, so duplicates are found case-sensitively
             ' whatever FCaseSensitive says. A Nothing name makes the Hashtable throw.
-            Dim deli As New Hashtable(Count)
+            Dim foundNames As New Hashtable(Count)
             Dim idx As Integer = 0
             ' Count is re-read on every pass because removals shrink the list. After a removal idx
             ' is not advanced, since the next item has moved into idx.
             While idx < Count
-                If deli.Contains(Me.Item(idx).Name) Then
+                If foundNames.Contains(Me.Item(idx).Name) Then
                     ' theList already has one object with this name
                     Me.RemoveItem(idx)
                     ' keep index pointing at next item
                 Else
-                    deli.Add(Me.Item(idx).Name, idx)
+                    foundNames.Add(Me.Item(idx).Name, idx)
                     idx = idx + 1 ' go to next item in ArrayList
                 End If
                 ' Runs on every pass, so one call raises HasChanged once per examined item, plus

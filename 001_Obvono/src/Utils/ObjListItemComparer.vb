@@ -31,8 +31,8 @@ Namespace Utils
         ''' <remarks>Siehe LCNAMExxx](LCNAMExxx) und [NAMExxx](NAMExxx)</remarks>
         Public Overridable Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
             ' Both arguments must implement IObjListItem, or the cast throws InvalidCastException.
-            Dim cpthx As IObjListItem = CType(x, IObjListItem)
-            Dim cpthy As IObjListItem = CType(y, IObjListItem)
+            Dim itemX As IObjListItem = CType(x, IObjListItem)
+            Dim itemY As IObjListItem = CType(y, IObjListItem)
 
             ' Each case converts a Boolean, so the result is -1 when the condition holds and 0
             ' otherwise, never positive. Example: NameAsc with "a","b" gives -1, and with "b","a"
@@ -40,35 +40,35 @@ Namespace Utils
             Select Case lngCompType
                 Case CompareType.NameDes
                     ' return true if x > y 
-                    Return CType(cpthx.Name > cpthy.Name, Integer)
+                    Return CType(itemX.Name > itemY.Name, Integer)
 
                 Case CompareType.NameAsc
                     ' return true if x < y 
-                    Return CType(cpthx.Name < cpthy.Name, Integer)
+                    Return CType(itemX.Name < itemY.Name, Integer)
 
                 Case CompareType.NameSame
                     ' return true if x = y 
-                    Return CType(cpthx.Name = cpthy.Name, Integer)
+                    Return CType(itemX.Name = itemY.Name, Integer)
 
                 Case CompareType.NameNotSame
                     ' return true if x != y 
-                    Return CType(cpthx.Name <> cpthy.Name, Integer)
+                    Return CType(itemX.Name <> itemY.Name, Integer)
 
                 Case CompareType.LCNameDes
                     ' return true if x > y 
-                    Return CType(LCase(cpthx.Name) > LCase(cpthy.Name), Integer)
+                    Return CType(LCase(itemX.Name) > LCase(itemY.Name), Integer)
 
                 Case CompareType.LCNameAsc
                     ' return true if x < y 
-                    Return CType(LCase(cpthx.Name) < LCase(cpthy.Name), Integer)
+                    Return CType(LCase(itemX.Name) < LCase(itemY.Name), Integer)
 
                 Case CompareType.LCNameSame
                     ' return true if x = y 
-                    Return CType(LCase(cpthx.Name) = LCase(cpthy.Name), Integer)
+                    Return CType(LCase(itemX.Name) = LCase(itemY.Name), Integer)
 
                 Case CompareType.LCNameNotSame
                     ' return true if x != y 
-                    Return CType(LCase(cpthx.Name) <> LCase(cpthy.Name), Integer)
+                    Return CType(LCase(itemX.Name) <> LCase(itemY.Name), Integer)
             End Select
             ' Reached only for a value outside CompareType.
             Return 0

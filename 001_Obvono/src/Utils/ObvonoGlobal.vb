@@ -37,7 +37,7 @@ Namespace Utils
 				' Both branches return the same time on different dates, because TimeSerial uses
 				' the minimum date. Results from the two branches must not be compared with each
 				' other.
-				res = New DateTime(599266080000000000)
+				res = #1/1/1900#
 				res = res.AddHours(theDateTime.Hour)
 				res = res.AddMinutes(theDateTime.Minute)
 				res = res.AddSeconds(theDateTime.Second)
@@ -457,13 +457,11 @@ Namespace Utils
 			Dim StartOfExtension As Integer
 			Dim StartOfFile As Integer
 			Dim [Char] As String
-			Dim j As Integer
 
 			' Suche die schließende \-Klammer!
 			StartOfExtension = 0
 			StartOfFile = 0
-			j = 0
-			For i = j To Len(FileName) - 1
+			For i = 0 To Len(FileName) - 1
 				k = Len(FileName) - i
 				[Char] = Mid(FileName, k, 1)
 				If [Char] = "." Then

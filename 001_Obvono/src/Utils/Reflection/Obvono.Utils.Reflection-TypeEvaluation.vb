@@ -47,14 +47,14 @@ Module TypeEvaluation
     ''' <returns>Eine <see cref="ArrayList"/>, beinhaltend die Instanzen.</returns>
     Public Function AllDerivedInstances(ByVal baseType As Type, Optional ByVal searchInAssembly As Assembly = Nothing, Optional ByVal throwException As Boolean = False) As ArrayList
         Dim Result As New ArrayList
-        Dim Instances As ArrayList = AllDerivedTypes(baseType, searchInAssembly)
+        Dim DerivedTypes As ArrayList = AllDerivedTypes(baseType, searchInAssembly)
 
-        For i As Integer = 0 To Instances.Count - 1
+        For i As Integer = 0 To DerivedTypes.Count - 1
             Try
                 ' Only public parameterless constructors are used. For a type without one,
                 ' GetConstructor returns Nothing and Invoke fails, so the type is left out unless
                 ' throwException is set. The results follow the order of AllDerivedTypes.
-                Result.Add(CType(Instances.Item(i), System.Type).GetConstructor(Type.EmptyTypes).Invoke(Nothing))
+                Result.Add(CType(DerivedTypes.Item(i), System.Type).GetConstructor(Type.EmptyTypes).Invoke(Nothing))
             Catch e As Exception
                 If throwException Then Throw e
             End Try
