@@ -30,7 +30,7 @@ Namespace Utils.Parser
 		End Function
 
 		''' <summary>
-		''' Shared Indexer
+		''' Indexer by position
 		''' </summary>
 		''' <param name="index">Item's index</param>
 		''' <value>Item</value>
@@ -45,7 +45,7 @@ Namespace Utils.Parser
 		End Property
 
 		''' <summary>
-		''' Shader Indexer
+		''' Indexer by name
 		''' </summary>
 		''' <param name="ItemName">ItemName</param>
 		''' <value>Item's Name</value>
