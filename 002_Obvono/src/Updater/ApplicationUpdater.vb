@@ -2,7 +2,7 @@ Imports System.ComponentModel
 Imports System.IO
 Imports System.Reflection
 Imports Obvono.Utils.ObvonoGlobal
-Imports Of_Updater_AppUpdaterServer = Obvono.Updater.UpdateProcess.AppUpdaterServer
+Imports AppUpdaterServer = Obvono.Updater.UpdateProcess.AppUpdaterServer
 
 Namespace Updater
 Public Class ApplicationUpdater
@@ -218,15 +218,15 @@ Public Class ApplicationUpdater
             FLastError = ""
             'collect newer version informations for your application, we will display it in the message
 
-            Dim newerVerTitle As String
-            Dim newerVerText As String
+            Dim newerVerNumber As String
+            Dim messageTitle As String
 
             If FAppName <> "?" Then
-                newerVerTitle = FNewestVersion
-                newerVerText = FAppName
+                newerVerNumber = FNewestVersion
+                messageTitle = FAppName
             Else
-                newerVerTitle = "(Unknown)"
-                newerVerText = "Application Updater"
+                newerVerNumber = "(Unknown)"
+                messageTitle = "Application Updater"
             End If
 
             If FNewFeatures <> "" Then
@@ -235,7 +235,7 @@ Public Class ApplicationUpdater
 
             Dim startUpdate As Boolean = True
             If showMessage Then
-                If MsgBox("The new Version " & newerVerTitle & " is available." & vbCrLf & newerVersionsText & vbCrLf & "Download and Install new Version now?", MsgBoxStyle.Information Or MsgBoxStyle.YesNo, newerVerText) <> MsgBoxResult.Yes Then
+                If MsgBox("The new Version " & newerVerNumber & " is available." & vbCrLf & newerVersionsText & vbCrLf & "Download and Install new Version now?", MsgBoxStyle.Information Or MsgBoxStyle.YesNo, messageTitle) <> MsgBoxResult.Yes Then
                     'exit this process of execute update
                     startUpdate = False
                 End If
@@ -347,7 +347,7 @@ Public Class ApplicationUpdater
 
 #Region " Event Handlers "
 
-    Private Sub AppUpdaterWS_GetCurrentVersionCompleted(ByVal sender As Object, ByVal e As Of_Updater_AppUpdaterServer.GetCurrentVersionCompletedEventArgs) Handles AppUpdaterWS.GetCurrentVersionCompleted
+    Private Sub AppUpdaterWS_GetCurrentVersionCompleted(ByVal sender As Object, ByVal e As AppUpdaterServer.GetCurrentVersionCompletedEventArgs) Handles AppUpdaterWS.GetCurrentVersionCompleted
 
         Dim info As New ApplicationUpdateEventArgs()
         If Assigned(e.Error) Then
