@@ -26,18 +26,15 @@ namespace Obvono.NetVert.Gui
                     System.IO.StreamReader strReader = new System.IO.StreamReader(System.IO.File.OpenRead(argumentList[0]));
                     frmMain.TxtFromVb.Text = strReader.ReadToEnd();
                     strReader.Close();
-                    strReader = null;
                     Application.Run(frmMain);
                 }
                 else if (argumentList[0].EndsWith(".cs"))
                 {
                     FrmMain frmMain = new FrmMain();
                     frmMain.TabMain.SelectedIndex = 1;
-                	System.IO.StreamReader strReader =
-                        new System.IO.StreamReader(System.IO.File.OpenRead(argumentList[0]));
+                    System.IO.StreamReader strReader = new System.IO.StreamReader(System.IO.File.OpenRead(argumentList[0]));
                     frmMain.TxtFromCS.Text = strReader.ReadToEnd();
                     strReader.Close();
-                    strReader = null;
                     Application.Run(frmMain);
                 }
                 else
